@@ -3,7 +3,7 @@ Public Class DTSchemaCompare
     Private Sub New()
     End Sub
 
-    Public Function SchemaEquals(parSourDT As DataTable, parTargetDT As DataTable) As Boolean
+    Public Shared Function SchemaEquals(parSourDT As DataTable, parTargetDT As DataTable) As Boolean
         ' The count check is needed because Except only finds source columns absent from the
         ' target. Column order is ignored.
         If parSourDT.Columns.Count <> parTargetDT.Columns.Count Then

@@ -33,6 +33,7 @@ Module Program
         Show("RemoveSameColumns", DataTableCompareTool.RemoveSameColumns(right, same))
         Show("GetDifferentRecordsDT", DataTableCompareTool.GetDifferentRecordsDT(sharedOnly.Tables(0), sharedOnly.Tables(1), same.Clone()))
         Show("GetSameRecordsDT", DataTableCompareTool.GetSameRecordsDT(sharedOnly.Tables(0), sharedOnly.Tables(1), same.Clone()))
+        Console.WriteLine("SchemaEquals: " & DTSchemaCompare.SchemaEquals(left, right))
         Console.WriteLine("GetDataTableToSqlWhereSqlTxt:" & DataTableTool.GetDataTableToSqlWhereSqlTxt(left))
     End Sub
 
