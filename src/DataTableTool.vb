@@ -13,7 +13,7 @@ Public Class DataTableTool
                         dc.DataType Is DataColumnTool.DataColumnDataType.TypeInt16 OrElse
                         dc.DataType Is DataColumnTool.DataColumnDataType.TypeInt32) Then
 
-                        resultTxt = resultTxt & (" And " & dc.ColumnName & " = " & dr(dc.ColumnName))
+                        resultTxt = resultTxt & (" And " & dc.ColumnName & " = " & Convert.ToString(dr(dc.ColumnName), Globalization.CultureInfo.InvariantCulture))
                     Else
                         ' Other types are quoted, with single quotes doubled.
                         resultTxt = resultTxt & (" And " & dc.ColumnName & " = '" & CStr(dr(dc.ColumnName)).Replace("'", "''") & "'")
