@@ -11,9 +11,8 @@ Public Class DTSchemaCompare
         End If
         Dim sourColumns = parSourDT.Columns.Cast(Of DataColumn)()
         Dim targetColumns = parTargetDT.Columns.Cast(Of DataColumn)()
-        Dim firstMissed = sourColumns.Except(targetColumns, DataColumnEqualityComparer.Instance)
-        Dim missedCount As Integer = firstMissed.Count
-        Return missedCount = 0
+        Dim missedColumns = sourColumns.Except(targetColumns, DataColumnEqualityComparer.Instance)
+        Return missedColumns.Count = 0
     End Function
 
 End Class

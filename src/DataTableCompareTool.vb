@@ -137,12 +137,10 @@ Public Class DataTableCompareTool
     ''' <param name="parSameSchemaDT">一个具有相同Schema的DataTable。</param>
     Public Shared Function RemoveDifferentColumns(ByRef parDS As DataSet, ByRef parSameSchemaDT As DataTable) As DataSet
         Dim resultDS As New DataSet()
-        With parDS
-            ' Every table in the set is handled, not only the first two.
-            For Each useDT As DataTable In parDS.Tables
-                resultDS.Tables.Add(RemoveColumns(useDT, parSameSchemaDT, RemoveColFlag.ColumnsDiff))
-            Next
-        End With
+        ' Every table in the set is handled, not only the first two.
+        For Each useDT As DataTable In parDS.Tables
+            resultDS.Tables.Add(RemoveColumns(useDT, parSameSchemaDT, RemoveColFlag.ColumnsDiff))
+        Next
         Return resultDS
     End Function
 
@@ -162,11 +160,9 @@ Public Class DataTableCompareTool
     ''' <param name="parSameSchemaDT">一个具有相同Schema的DataTable。</param>
     Public Shared Function RemoveSameColumns(ByRef parDS As DataSet, ByRef parSameSchemaDT As DataTable) As DataSet
         Dim resultDS As New DataSet()
-        With parDS
-            For Each useDT As DataTable In parDS.Tables
-                resultDS.Tables.Add(RemoveColumns(useDT, parSameSchemaDT, RemoveColFlag.ColumsSame))
-            Next
-        End With
+        For Each useDT As DataTable In parDS.Tables
+            resultDS.Tables.Add(RemoveColumns(useDT, parSameSchemaDT, RemoveColFlag.ColumsSame))
+        Next
         Return resultDS
     End Function
 
