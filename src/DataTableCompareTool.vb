@@ -216,10 +216,10 @@ Public Class DataTableCompareTool
             ' throw if a key repeats.
             parSameSchemaDT.BeginLoadData()
             For Each dr As DataRow In ds.Tables(0).Rows
-                Dim pDRs() As DataRow = dr.GetChildRows(sRelationDT1)
+                Dim childDRs() As DataRow = dr.GetChildRows(sRelationDT1)
                 ' A row of the first table with no equal row in the second goes in. Its
                 ' columns are copied by name, and result columns it lacks keep their defaults.
-                If pDRs Is Nothing OrElse pDRs.Length = 0 Then
+                If childDRs Is Nothing OrElse childDRs.Length = 0 Then
                     Dim resultNewDR As DataRow = parSameSchemaDT.NewRow()
                     For Each col As DataColumn In parSameSchemaDT.Columns
                         If (dr.Table.Columns.Contains(col.ColumnName)) Then
@@ -233,8 +233,8 @@ Public Class DataTableCompareTool
             For Each dr As DataRow In ds.Tables(1).Rows
                 ' The second relation runs the other way, so rows found only in the second
                 ' table are added too.
-                Dim pDRs() As DataRow = dr.GetChildRows(sRelationDT2)
-                If pDRs Is Nothing OrElse pDRs.Length = 0 Then
+                Dim childDRs() As DataRow = dr.GetChildRows(sRelationDT2)
+                If childDRs Is Nothing OrElse childDRs.Length = 0 Then
                     Dim resultNewDR As DataRow = parSameSchemaDT.NewRow()
                     For Each col As DataColumn In parSameSchemaDT.Columns
                         If (dr.Table.Columns.Contains(col.ColumnName)) Then
@@ -283,8 +283,8 @@ Public Class DataTableCompareTool
             ' Only the first table's rows are taken, one per matched row, so duplicates repeat
             ' unless a key merges them.
             For Each dr As DataRow In ds.Tables(0).Rows
-                Dim pDRs() As DataRow = dr.GetChildRows(sRelationDT1)
-                If pDRs IsNot Nothing AndAlso pDRs.Length > 0 Then
+                Dim childDRs() As DataRow = dr.GetChildRows(sRelationDT1)
+                If childDRs IsNot Nothing AndAlso childDRs.Length > 0 Then
                     ' ItemArray is placed by position, so parSameSchemaDT must list its
                     ' columns in parDT1's order. With a primary key, a row whose key already
                     ' exists updates that row instead of adding one. Loaded rows are left
